@@ -10,24 +10,7 @@ Namespace ASP
     <System.Runtime.CompilerServices.CompilerGlobalScope()>
     Public Class admin_passwordresetportal_verificationpolicies_default_aspx
         Inherits Global.admin_passwordresetportal_verificationpolicies_default
-
-        Protected WithEvents Head1 As Global.System.Web.UI.HtmlControls.HtmlHead
-
-        Protected WithEvents litHead As Global.System.Web.UI.WebControls.Literal
-
-        Protected WithEvents form1 As Global.System.Web.UI.HtmlControls.HtmlForm
-
-        Protected WithEvents Image2 As Global.System.Web.UI.WebControls.Image
-
-        Protected WithEvents SqlDataSource2 As Global.System.Web.UI.WebControls.SqlDataSource
-
-        Protected WithEvents CheckForConflicstButton As Global.System.Web.UI.WebControls.LinkButton
-
-        Protected WithEvents NoPoliciesButton As Global.System.Web.UI.WebControls.LinkButton
-
-        Protected WithEvents LoadingAnimation As Global.System.Web.UI.WebControls.Image
-
-        Protected WithEvents GridActions As Global.System.Web.UI.HtmlControls.HtmlGenericControl
+        Implements System.Web.SessionState.IRequiresSessionState
 
         Public Sub New()
             Me.AppRelativeVirtualPath = "~/admin/passwordresetportal/verificationpolicies/default.aspx"
