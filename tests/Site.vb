@@ -47,6 +47,7 @@ Public Class Site
     Public Sub Dispose() Implements IDisposable.Dispose
         Server.Kill(True)
         Server.WaitForExit()
+        Directory.Delete(Data, True)
     End Sub
 
     Public Function Sql(statement As String) As Object

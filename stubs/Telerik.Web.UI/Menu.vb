@@ -68,7 +68,16 @@ Namespace Telerik.Web.UI
         Public ReadOnly Property Items As New List(Of RadMenuItem)
 
         Public Function FindItemByText(text As String) As RadMenuItem
-            Return Items.Concat(Items.SelectMany(Function(item) item.Items)).FirstOrDefault(Function(item) item.Text = text)
+            Return FindItemByText(Items, text)
+        End Function
+
+        ' Searches every level.
+        Private Shared Function FindItemByText(items As List(Of RadMenuItem), text As String) As RadMenuItem
+            For Each item In items
+                Dim found As RadMenuItem = If(item.Text = text, item, FindItemByText(item.Items, text))
+                If found IsNot Nothing Then Return found
+            Next
+            Return Nothing
         End Function
 
         Protected Overrides Sub OnPreRender(e As EventArgs)
