@@ -132,9 +132,9 @@
         <telerik:RadMenu runat="server" ID="RadMenu1" Skin="Metro"  
                             style="padding-left: 15px; z-index: 10;" OnClientItemClicking="onGridMenuClicked"
                             BorderColor="Transparent" BackColor="Transparent" ForeColor="Transparent"   
-                            ClickToOpen="True" ExpandAnimation-Duration="1" CollapseAnimation-Duration="1" Value="RootMenu" OnItemClick="RadMenu1_ItemClick">
+                            ClickToOpen="True" ExpandAnimation-Duration="1" CollapseAnimation-Duration="1" OnItemClick="RadMenu1_ItemClick">
                             <Items>
-                                <telerik:RadMenuItem GroupSettings-OffsetY="2" GroupSettings-OffsetX="1" PostBack="false" style="height:18px; margin-top: -2px; cursor: pointer;" ImageUrl="~/images/action3.png" HoveredImageUrl="~/images/action3_hover.png" ExpandedImageUrl="~/images/action3_expanded.png">
+                                <telerik:RadMenuItem GroupSettings-OffsetY="2" GroupSettings-OffsetX="1" PostBack="false" Value="RootMenu" style="height:18px; margin-top: -2px; cursor: pointer;" ImageUrl="~/images/action3.png" HoveredImageUrl="~/images/action3_hover.png" ExpandedImageUrl="~/images/action3_expanded.png">
                                     <Items>
                                         <telerik:RadMenuItem FocusedCssClass="BaseColor" Text="Apply Policy to Users" ImageUrl="~/images/black-user-accounts-16.png" style="cursor: pointer;" />    
                                         <telerik:RadMenuItem FocusedCssClass="BaseColor" Text="Send Enrollment Email 1" ImageUrl="~/images/black-email-templates-16.png" style="cursor: pointer;" />    

@@ -1,5 +1,6 @@
 ' One test a job of the Verification Policies screen (shared/JOBS.md), through the running site.
 Imports System.Net
+Imports Microsoft.Playwright
 Imports Xunit
 
 <Collection("Site")>
@@ -82,20 +83,36 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J6_SendsEnrollmentEmailOneAndShowsTheNewCountsButNotForAPolicyWithoutUsers()
+    Public Async Function J6_SendsEnrollmentEmailOneAndShowsTheNewCountsButNotForAPolicyWithoutUsers() As Task
         Dim policy As Integer = Site.NewPolicy("Mailed")
         Site.NewPolicy("Unmailed")
         Dim user As String = Site.NewUser("Mailed")
         Site.Sql($"INSERT INTO PR_VerificationPoliciesACL VALUES ({policy}, '{user}', 0)")
+        Dim admin As String = Site.NewAdmin()
 
-        Dim page As Browser = New Browser(Site.NewAdmin()).Open()
+        Dim page As Browser = New Browser(admin).Open()
+        ' In Chromium, which dismisses the confirmation: the menu closes and nothing is sent.
+        Using playwright As IPlaywright = Await Microsoft.Playwright.Playwright.CreateAsync()
+            Dim tab As IPage = Await (Await playwright.Chromium.LaunchAsync(New BrowserTypeLaunchOptions With {.ExecutablePath = "/usr/bin/chromium"})).NewPageAsync()
+            Dim errors As New List(Of String)
+            AddHandler tab.PageError, Sub(sender, message) errors.Add(message)
+            Await tab.GotoAsync(Site.Root & "/signin.aspx?ReturnUrl=" & Site.PagePath)
+            Await tab.FillAsync("[name=UserID]", admin)
+            Await tab.FillAsync("[name=ScreenResolution]", "1920x1080")
+            Await tab.ClickAsync("button")
+            Dim menu As ILocator = tab.Locator("#" & page.Row("Mailed").Id.Replace("$", "_") & " span[data-value]")
+            Await menu.Locator("img").ClickAsync()
+            Await menu.GetByText("Send Enrollment Email 1").ClickAsync()
+            Assert.Empty(errors)
+            Assert.False(Await menu.Locator("ul").IsVisibleAsync())
+        End Using
         Assert.Contains("radMenuItemClicking(this, &#39;onGridMenuClicked&#39;, &#39;Send Enrollment Email 1&#39;", page.Row("Mailed").Html)
         Assert.Contains("<li title=""This policy has not been applied to any users."" style=""color:#999"">Send Enrollment Email 1</li>", page.Row("Unmailed").Html)
         page.PostBack(page.Row("Mailed").Id & "$RadMenu1", "0:1")
         Assert.Equal("Email Notifications Successfully Sent", page.Popup())
         Assert.Equal({"Subject 1"}, Site.Mail(user))
         Assert.Contains("Mailed 1 0 1 0 0", page.RowText("Mailed"))
-    End Sub
+    End Function
 
     <Fact>
     Public Sub J7_OpensTheUsersInMultiplePoliciesAndTheUsersWithNoPolicyPages()

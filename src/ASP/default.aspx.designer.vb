@@ -310,6 +310,7 @@ Namespace ASP
             item.GroupSettings.OffsetY = 2
             item.GroupSettings.OffsetX = 1
             item.PostBack = False
+            item.Value = "RootMenu"
             CType(item, IAttributeAccessor).SetAttribute("style", "height:18px; margin-top: -2px; cursor: pointer;")
             item.ImageUrl = "~/images/action3.png"
             item.HoveredImageUrl = "~/images/action3_hover.png"
@@ -335,7 +336,6 @@ Namespace ASP
             menu.ClickToOpen = True
             menu.ExpandAnimation.Duration = 1
             menu.CollapseAnimation.Duration = 1
-            CType(menu, IAttributeAccessor).SetAttribute("Value", "RootMenu")
             menu.Items.Add(BuildActionsRootMenuItem())
             AddHandler menu.ItemClick, AddressOf RadMenu1_ItemClick
             Return menu

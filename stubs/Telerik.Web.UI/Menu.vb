@@ -1,6 +1,7 @@
 ' Stand-in for Telerik's RadMenu (Telerik.Web.UI), written from the callers in this site: each root item shows as its
-' image and opens its sub-items on click; clicking an enabled sub-item calls the OnClientItemClicking function, then
-' posts back and raises ItemClick. Animations, group settings and skins only keep their values.
+' image and opens its sub-items on click, and findItemByValue on the client finds a root item by its Value; clicking
+' an enabled sub-item calls the OnClientItemClicking function, then posts back and raises ItemClick. Animations, group
+' settings and skins only keep their values.
 Namespace Telerik.Web.UI
 
     Public Enum AnimationType
@@ -49,9 +50,10 @@ Namespace Telerik.Web.UI
 
         ' The client-side sender and event arguments that the OnClientItemClicking function is handed.
         Private Const ClickScript As String = "function radMenuItemClicking(link, handler, text, postBack) {
-    var cancel = false, group = link.parentNode.parentNode;
+    var cancel = false, menu = link.parentNode.parentNode.parentNode.parentNode;
     var sender = { findItemByValue: function (value) {
-        return link.closest('[value=""' + value + '""]') && { close: function () { group.style.display = 'none'; } }; } };
+        var item = Array.prototype.find.call(menu.children, function (root) { return root.getAttribute('data-value') == value; });
+        return item ? { close: function () { item.lastChild.style.display = 'none'; } } : null; } };
     var eventArgs = { get_item: function () { return { get_text: function () { return text; } }; },
         set_cancel: function (value) { cancel = value; } };
     if (handler) window[handler](sender, eventArgs);
@@ -87,8 +89,8 @@ Namespace Telerik.Web.UI
 
         Protected Overrides Sub RenderContents(writer As HtmlTextWriter)
             For root As Integer = 0 To Items.Count - 1
-                writer.Write("<img src=""{0}"" alt="""" style=""cursor:pointer"" onclick=""var s=this.nextSibling.style;s.display=s.display?'':'none'"" />",
-                    ResolveUrl(Items(root).ImageUrl))
+                writer.Write("<span data-value=""{0}""><img src=""{1}"" alt="""" style=""cursor:pointer"" onclick=""var s=this.nextSibling.style;s.display=s.display?'':'none'"" />",
+                    HttpUtility.HtmlAttributeEncode(Items(root).Value), ResolveUrl(Items(root).ImageUrl))
                 writer.Write("<ul style=""display:none;position:absolute;list-style:none;margin:0;padding:4px;color:#000;background:#fff;border:1px solid #999"">")
                 For index As Integer = 0 To Items(root).Items.Count - 1
                     Dim item = Items(root).Items(index)
@@ -101,7 +103,7 @@ Namespace Telerik.Web.UI
                         writer.Write("<li title=""{0}"" style=""color:#999"">{1}</li>", HttpUtility.HtmlAttributeEncode(item.ToolTip), HttpUtility.HtmlEncode(item.Text))
                     End If
                 Next
-                writer.Write("</ul>")
+                writer.Write("</ul></span>")
             Next
         End Sub
 
