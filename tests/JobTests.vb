@@ -91,7 +91,7 @@ Public Class JobTests
         Dim admin As String = Site.NewAdmin()
 
         Dim page As Browser = New Browser(admin).Open()
-        ' In Chromium, which dismisses the confirmation: the menu closes and nothing is sent.
+        ' In Chromium, which dismisses the confirmation: the menu closes without a script error.
         Using playwright As IPlaywright = Await Microsoft.Playwright.Playwright.CreateAsync()
             Dim tab As IPage = Await (Await playwright.Chromium.LaunchAsync(New BrowserTypeLaunchOptions With {.ExecutablePath = "/usr/bin/chromium"})).NewPageAsync()
             Dim errors As New List(Of String)
