@@ -48,7 +48,7 @@ Namespace ASP
 
         Private Function BuildStartupCodeBlock() As RadCodeBlock
             Dim codeBlock As New RadCodeBlock()
-            CType(codeBlock, Control).SetRenderMethodDelegate(New RenderMethod(AddressOf RenderStartupCodeBlock))
+            codeBlock.SetRenderMethodDelegate(New RenderMethod(AddressOf RenderStartupCodeBlock))
             Return codeBlock
         End Function
 
@@ -77,7 +77,7 @@ Namespace ASP
         Private Function BuildRadCodeBlock1() As RadCodeBlock
             Dim codeBlock As New RadCodeBlock()
             RadCodeBlock1 = codeBlock
-            CType(codeBlock, Control).ID = "RadCodeBlock1"
+            codeBlock.ID = "RadCodeBlock1"
             Dim script As New LiteralControl(String.Join(vbCrLf, New String() {
                 "",
                 "<script type=""text/javascript"">",
@@ -141,16 +141,16 @@ Namespace ASP
         Private Function BuildRadScriptManager1() As RadScriptManager
             Dim scriptManager As New RadScriptManager()
             RadScriptManager1 = scriptManager
-            CType(scriptManager, Control).ID = "RadScriptManager1"
-            CType(scriptManager, ScriptManager).AsyncPostBackTimeout = 3600
+            scriptManager.ID = "RadScriptManager1"
+            scriptManager.AsyncPostBackTimeout = 3600
             Return scriptManager
         End Function
 
         Private Function BuildRadAjaxManager1() As RadAjaxManager
             Dim ajaxManager As New RadAjaxManager()
             RadAjaxManager1 = ajaxManager
-            CType(ajaxManager, Control).ApplyStyleSheetSkin(Me)
-            CType(ajaxManager, Control).ID = "RadAjaxManager1"
+            ajaxManager.ApplyStyleSheetSkin(Me)
+            ajaxManager.ID = "RadAjaxManager1"
             CType(ajaxManager, IAttributeAccessor).SetAttribute("AsyncPostBackTimeout", "3600")
             Dim updatedGrid As New AjaxUpdatedControl()
             updatedGrid.ControlID = "RadGrid1"
@@ -266,7 +266,7 @@ Namespace ASP
 
         Private Function BuildApplyPolicyMenuItem() As RadMenuItem
             Dim item As New RadMenuItem()
-            CType(item, Control).ApplyStyleSheetSkin(Me)
+            item.ApplyStyleSheetSkin(Me)
             item.FocusedCssClass = "BaseColor"
             item.Text = "Apply Policy to Users"
             item.ImageUrl = "~/images/black-user-accounts-16.png"
@@ -276,7 +276,7 @@ Namespace ASP
 
         Private Function BuildEnrollmentEmail1MenuItem() As RadMenuItem
             Dim item As New RadMenuItem()
-            CType(item, Control).ApplyStyleSheetSkin(Me)
+            item.ApplyStyleSheetSkin(Me)
             item.FocusedCssClass = "BaseColor"
             item.Text = "Send Enrollment Email 1"
             item.ImageUrl = "~/images/black-email-templates-16.png"
@@ -286,7 +286,7 @@ Namespace ASP
 
         Private Function BuildEnrollmentEmail2MenuItem() As RadMenuItem
             Dim item As New RadMenuItem()
-            CType(item, Control).ApplyStyleSheetSkin(Me)
+            item.ApplyStyleSheetSkin(Me)
             item.FocusedCssClass = "BaseColor"
             item.Text = "Send Enrollment Email 2"
             item.ImageUrl = "~/images/black-email-templates-16.png"
@@ -296,7 +296,7 @@ Namespace ASP
 
         Private Function BuildEnrollmentEmail3MenuItem() As RadMenuItem
             Dim item As New RadMenuItem()
-            CType(item, Control).ApplyStyleSheetSkin(Me)
+            item.ApplyStyleSheetSkin(Me)
             item.FocusedCssClass = "BaseColor"
             item.Text = "Send Enrollment Email 3"
             item.ImageUrl = "~/images/black-email-templates-16.png"
@@ -306,7 +306,7 @@ Namespace ASP
 
         Private Function BuildActionsRootMenuItem() As RadMenuItem
             Dim item As New RadMenuItem()
-            CType(item, Control).ApplyStyleSheetSkin(Me)
+            item.ApplyStyleSheetSkin(Me)
             item.GroupSettings.OffsetY = 2
             item.GroupSettings.OffsetX = 1
             item.PostBack = False
@@ -324,15 +324,15 @@ Namespace ASP
 
         Private Function BuildRadMenu1() As RadMenu
             Dim menu As New RadMenu()
-            CType(menu, Control).TemplateControl = Me
-            CType(menu, Control).ApplyStyleSheetSkin(Me)
-            CType(menu, Control).ID = "RadMenu1"
-            CType(menu, RadDataBoundControl).Skin = "Metro"
+            menu.TemplateControl = Me
+            menu.ApplyStyleSheetSkin(Me)
+            menu.ID = "RadMenu1"
+            menu.Skin = "Metro"
             CType(menu, IAttributeAccessor).SetAttribute("style", "padding-left: 15px; z-index: 10;")
             menu.OnClientItemClicking = "onGridMenuClicked"
-            CType(menu, RadDataBoundControl).BorderColor = System.Drawing.Color.Transparent
-            CType(menu, RadDataBoundControl).BackColor = System.Drawing.Color.Transparent
-            CType(menu, RadDataBoundControl).ForeColor = System.Drawing.Color.Transparent
+            menu.BorderColor = System.Drawing.Color.Transparent
+            menu.BackColor = System.Drawing.Color.Transparent
+            menu.ForeColor = System.Drawing.Color.Transparent
             menu.ClickToOpen = True
             menu.ExpandAnimation.Duration = 1
             menu.CollapseAnimation.Duration = 1
@@ -649,17 +649,17 @@ Namespace ASP
         End Sub
 
         Private Sub BuildFilterMenu(filterMenu As GridFilterMenu)
-            CType(filterMenu, RadDataBoundControl).Skin = "Metro"
-            CType(filterMenu, RadDataBoundControl).EnableTheming = True
-            CType(filterMenu, RadMenu).CollapseAnimation.Type = AnimationType.OutQuint
-            CType(filterMenu, RadMenu).CollapseAnimation.Duration = 200
+            filterMenu.Skin = "Metro"
+            filterMenu.EnableTheming = True
+            filterMenu.CollapseAnimation.Type = AnimationType.OutQuint
+            filterMenu.CollapseAnimation.Duration = 200
         End Sub
 
         Private Function BuildRadGrid1() As RadGrid
             Dim grid As New RadGrid()
             RadGrid1 = grid
-            CType(grid, Control).ApplyStyleSheetSkin(Me)
-            CType(grid, Control).ID = "RadGrid1"
+            grid.ApplyStyleSheetSkin(Me)
+            grid.ID = "RadGrid1"
             grid.AllowPaging = True
             grid.AllowSorting = True
             grid.ShowStatusBar = True
@@ -717,7 +717,7 @@ Namespace ASP
 
         Private Function BuildComboBoxItem(text As String, value As String, imageUrl As String) As RadComboBoxItem
             Dim item As New RadComboBoxItem()
-            CType(item, Control).ApplyStyleSheetSkin(Me)
+            item.ApplyStyleSheetSkin(Me)
             item.Text = text
             item.Value = value
             item.ImageUrl = imageUrl
@@ -727,16 +727,16 @@ Namespace ASP
         Private Function BuildGridActionsComboBox() As RadComboBox
             Dim comboBox As New RadComboBox()
             GridActionsComboBox = comboBox
-            CType(comboBox, Control).ApplyStyleSheetSkin(Me)
-            CType(comboBox, Control).ID = "GridActionsComboBox"
-            CType(comboBox, RadDataBoundControl).Skin = "Metro"
-            CType(comboBox, RadDataBoundControl).Width = WebControls.Unit.Pixel(160)
+            comboBox.ApplyStyleSheetSkin(Me)
+            comboBox.ID = "GridActionsComboBox"
+            comboBox.Skin = "Metro"
+            comboBox.Width = WebControls.Unit.Pixel(160)
             comboBox.AutoPostBack = True
             comboBox.OnClientSelectedIndexChanging = "GridActionsIndexChanging"
             Dim promptItem As New RadComboBoxItem()
-            CType(promptItem, Control).ApplyStyleSheetSkin(Me)
+            promptItem.ApplyStyleSheetSkin(Me)
             promptItem.Text = "Grid Layout Actions..."
-            CType(promptItem, WebControl).Font.Italic = True
+            promptItem.Font.Italic = True
             comboBox.Items.Add(promptItem)
             comboBox.Items.Add(BuildComboBoxItem("Save Grid Layout", "Save", "/images/black-save-16.png"))
             comboBox.Items.Add(BuildComboBoxItem("Reset to 10 Records", "10", "/images/black-bars-10-16.png"))
@@ -778,11 +778,11 @@ Namespace ASP
         Private Function BuildMainPanel() As RadAjaxPanel
             Dim panel As New RadAjaxPanel()
             MainPanel = panel
-            CType(panel, Control).ApplyStyleSheetSkin(Me)
-            CType(panel, Control).ID = "MainPanel"
-            CType(panel, WebControl).Width = WebControls.Unit.Percentage(100)
-            CType(panel, WebControl).Height = WebControls.Unit.Percentage(100)
-            CType(panel, WebControl).CssClass = "mainPanel"
+            panel.ApplyStyleSheetSkin(Me)
+            panel.ID = "MainPanel"
+            panel.Width = WebControls.Unit.Percentage(100)
+            panel.Height = WebControls.Unit.Percentage(100)
+            panel.CssClass = "mainPanel"
             Dim parser As IParserAccessor = panel
             parser.AddParsedSubObject(New LiteralControl(vbCrLf & "        <div id=""innerPageContainer"" class=""innerPageContainer"" style=""overflow: visible;"">" & vbCrLf & "        <div id=""paddingContainer"" class=""paddingContainer"">" & vbCrLf & "     <div class=""title"">"))
             parser.AddParsedSubObject(BuildImage2())
