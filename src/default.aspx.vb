@@ -57,12 +57,12 @@ Partial Class admin_passwordresetportal_verificationpolicies_default
         ' registers as a change.
         GridActionsComboBox.SelectedValue = "Grid Layout Actions..."
 
-        Dim sbJavascript As String = "displayPopupMessage('Grid Settings Successfully Saved.');"
-        ScriptManager.RegisterStartupScript(Me, Me.GetType, "runJavaScript", sbJavascript.ToString, True)
+        Dim Javascript As String = "displayPopupMessage('Grid Settings Successfully Saved.');"
+        ScriptManager.RegisterStartupScript(Me, Me.GetType, "runJavaScript", Javascript, True)
     End Sub
 
     Protected Sub RadMenu1_ItemClick(ByVal sender As Object, ByVal e As Telerik.Web.UI.RadMenuEventArgs)
-        Dim CommandArguments As String = e.Item.Value.ToString()
+        Dim CommandArguments As String = e.Item.Value
 
         ' The parts come from the value built in RadGrid1_ItemDataBound: index 0 is the policy ID
         ' and index 1 is the policy name. The separator must stay the same in both places.
@@ -73,20 +73,20 @@ Partial Class admin_passwordresetportal_verificationpolicies_default
             VerificationPolicy.SendEnrollmentEmail(CommandArgument(0), 1)
             RadGrid1.Rebind()
 
-            Dim sbJavascript As String = "displayPopupMessage('Email Notifications Successfully Sent');"
-            ScriptManager.RegisterStartupScript(Me, Me.GetType, "runJavaScript", sbJavascript.ToString, True)
+            Dim Javascript As String = "displayPopupMessage('Email Notifications Successfully Sent');"
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "runJavaScript", Javascript, True)
         ElseIf MenuItem = "Send Enrollment Email 2" Then
             VerificationPolicy.SendEnrollmentEmail(CommandArgument(0), 2)
             RadGrid1.Rebind()
 
-            Dim sbJavascript As String = "displayPopupMessage('Email Notifications Successfully Sent');"
-            ScriptManager.RegisterStartupScript(Me, Me.GetType, "runJavaScript", sbJavascript.ToString, True)
+            Dim Javascript As String = "displayPopupMessage('Email Notifications Successfully Sent');"
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "runJavaScript", Javascript, True)
         ElseIf MenuItem = "Send Enrollment Email 3" Then
             VerificationPolicy.SendEnrollmentEmail(CommandArgument(0), 3)
             RadGrid1.Rebind()
 
-            Dim sbJavascript As String = "displayPopupMessage('Email Notifications Successfully Sent');"
-            ScriptManager.RegisterStartupScript(Me, Me.GetType, "runJavaScript", sbJavascript.ToString, True)
+            Dim Javascript As String = "displayPopupMessage('Email Notifications Successfully Sent');"
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "runJavaScript", Javascript, True)
         ElseIf MenuItem = "Apply Policy to Users" Then
             ' Only the policy name is URL-encoded, because it is free text while the ID is not.
             Dim URL As String = "permissions.aspx?VerificationPolicyID=" & CommandArgument(0) & "&policyname=" & Web.HttpContext.Current.Server.UrlEncode(CommandArgument(1))
@@ -100,9 +100,9 @@ Partial Class admin_passwordresetportal_verificationpolicies_default
 
             ' DataKeyValues only holds the fields listed in the grid's DataKeyNames.
             ' VerificationPolicyID, PolicyName and TotalUsers must all stay listed there.
-            Dim VerificationPolicyID As String = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("VerificationPolicyID").ToString
-            Dim PolicyName As String = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("PolicyName").ToString
-            Dim TotalUsers As String = CType(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("TotalUsers").ToString
+            Dim VerificationPolicyID As String = e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)("VerificationPolicyID").ToString
+            Dim PolicyName As String = e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)("PolicyName").ToString
+            Dim TotalUsers As String = e.Item.OwnerTableView.DataKeyValues(e.Item.ItemIndex)("TotalUsers").ToString
 
             ' This joins the ID and name with the same character that RadMenu1_ItemClick splits
             ' on.
