@@ -1,4 +1,4 @@
-' One test a job of the Verification Policies screen (shared/JOBS.md), through the running site.
+' One test a job of the Verification Policies screen, through the running site.
 Imports System.Net
 Imports Microsoft.Playwright
 Imports Xunit
@@ -12,7 +12,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J1_ListsEveryPolicyWithItsCountsInTheThemeAndThePagesOfTheSavedLayout()
+    Public Sub ListsEveryPolicyWithItsCountsInTheThemeAndThePagesOfTheSavedLayout()
         Dim policy As Integer = Site.NewPolicy("Listed", "Its description")
         Dim enrolled As String = Site.NewUser("Enrolled", enrolled:=1, sent1:=1)
         Site.Sql($"INSERT INTO PR_VerificationPoliciesACL VALUES ({policy}, '{Site.NewUser("Plain")}', 0), ({policy}, '{enrolled}', 0)")
@@ -36,7 +36,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J2_SendsAUserWithoutTheRoleToTheErrorPageAndARequestWithNoSessionToSignIn()
+    Public Sub SendsAUserWithoutTheRoleToTheErrorPageAndARequestWithNoSessionToSignIn()
         Site.Sql("INSERT INTO SecurityAdminRoles VALUES ('other', 'PR Other Role')")
         Dim page As Browser = New Browser("other").Open()
         Assert.Equal(HttpStatusCode.Found, page.Status)
@@ -48,7 +48,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J3_ExpandsEachPolicyToItsOwnUsersGroupsAndAllUsers()
+    Public Sub ExpandsEachPolicyToItsOwnUsersGroupsAndAllUsers()
         Dim first As Integer = Site.NewPolicy("Nested A")
         Dim second As Integer = Site.NewPolicy("Nested B")
         Site.NewPolicy("Nested C")
@@ -65,7 +65,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J4_OpensTheEditPageOfTheClickedPolicy()
+    Public Sub OpensTheEditPageOfTheClickedPolicy()
         Dim policy As Integer = Site.NewPolicy("Edited")
         Dim page As Browser = New Browser(Site.NewAdmin()).Open()
         page.PostBack(page.Row("Edited").Id & "$LinkButton1")
@@ -74,7 +74,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J5_AppliesThePolicyToUsersOnThePermissionsPage()
+    Public Sub AppliesThePolicyToUsersOnThePermissionsPage()
         Dim policy As Integer = Site.NewPolicy("Sales & Marketing")
         Dim page As Browser = New Browser(Site.NewAdmin()).Open()
         page.PostBack(page.Row("Sales &amp; Marketing").Id & "$RadMenu1", "0:0")
@@ -83,7 +83,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Async Function J6_SendsEnrollmentEmailOneAndShowsTheNewCountsButNotForAPolicyWithoutUsers() As Task
+    Public Async Function SendsEnrollmentEmailOneAndShowsTheNewCountsButNotForAPolicyWithoutUsers() As Task
         Dim policy As Integer = Site.NewPolicy("Mailed")
         Site.NewPolicy("Unmailed")
         Dim user As String = Site.NewUser("Mailed")
@@ -115,7 +115,7 @@ Public Class JobTests
     End Function
 
     <Fact>
-    Public Sub J7_OpensTheUsersInMultiplePoliciesAndTheUsersWithNoPolicyPages()
+    Public Sub OpensTheUsersInMultiplePoliciesAndTheUsersWithNoPolicyPages()
         Dim page As Browser = New Browser(Site.NewAdmin()).Open()
         Assert.Equal("/admin/passwordresetportal/verificationpolicies/checkconflicts.aspx", page.PostBack("CheckForConflicstButton").Location)
         page.Open()
@@ -123,7 +123,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J8_KeepsTheChosenLayoutForTheNextVisit()
+    Public Sub KeepsTheChosenLayoutForTheNextVisit()
         For index As Integer = 1 To 31
             Site.NewPolicy("Layout" & index)
         Next
@@ -147,7 +147,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J9_DisablesTheLayoutBoxAndTheEmailItemsOnAPassiveNode()
+    Public Sub DisablesTheLayoutBoxAndTheEmailItemsOnAPassiveNode()
         Dim policy As Integer = Site.NewPolicy("Passive")
         Site.Sql($"INSERT INTO PR_VerificationPoliciesACL VALUES ({policy}, '{Site.NewUser("Passive")}', 0)")
         Dim page As Browser = New Browser(Site.NewAdmin(), passive:=True).Open()
