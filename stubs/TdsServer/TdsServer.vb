@@ -37,7 +37,9 @@ Module TdsServer
                     Case &H12 ' pre-login: version, and no encryption
                         writer.Write(New Byte() {0, 0, &HB, 0, 6, 1, 0, &H11, 0, 1, &HFF, &H10, 0, 7, &HD0, 0, 0, 2})
                     Case &H10 ' login: the collation, the login acknowledgement, done
-                        writer.Write(New Byte() {&HE3, 8, 0, 7, 5, &H9, &H4, &HD0, 0, &H34, 0, &HAD, &H32, 0, 1, &H74, 0, 0, 4, &H14})
+                        writer.Write(New Byte() {&HE3, 8, 0, 7, 5})
+                        writer.Write(Collation)
+                        writer.Write(New Byte() {0, &HAD, &H32, 0, 1, &H74, 0, 0, 4, &H14})
                         writer.Write(Encoding.Unicode.GetBytes("Microsoft SQL Server"))
                         writer.Write(New Byte() {&H10, 0, 0, 0})
                         WriteDone(writer, 0, 0)
@@ -181,8 +183,8 @@ Module TdsServer
         For column As Integer = 0 To reader.FieldCount - 1
             Dim index As Integer = column
             Dim values = rows.Select(Function(row) row(index)).Where(Function(value) value IsNot DBNull.Value).ToList()
-            integers(column) = If(values.Count = 0, reader.GetDataTypeName(column).ToUpperInvariant().Contains("INT") OrElse reader.GetDataTypeName(column).ToUpperInvariant() = "BIT",
-                values.All(Function(value) TypeOf value Is Long))
+            Dim declared As String = reader.GetDataTypeName(column).ToUpperInvariant()
+            integers(column) = If(values.Count = 0, declared.Contains("INT") OrElse declared = "BIT", values.All(Function(value) TypeOf value Is Long))
             writer.Write(0)
             writer.Write(CUShort(1))
             If integers(column) Then
